@@ -23,7 +23,7 @@ Public Class Form1
     Private ReadOnly _webClient As New WebClient
     Private _finished As Klaar
     Private _ophaalLocatie As String
-    Private Const WebOrg As String = "https://updates.example/"
+    Private ReadOnly WebOrg As String = If(Environment.GetEnvironmentVariable("WEBORG"), "https://updates.example/")
     Private _internetVersie As String = ""
     Public Enum Klaar
         Bezig
@@ -131,7 +131,7 @@ Public Class Form1
 
     Private Sub StartServiceTool()
         Dim startInfoPgr As New ProcessStartInfo
-        startInfoPgr.FileName = _instalLocation & "\ID_Servicetool.exe "
+        startInfoPgr.FileName = _instalLocation & "\ID_Servicetool.exe"
         If ckbCreatedShortcutServicetool.Checked Then
             startInfoPgr.Arguments = "ID_Servicetool.exe /sct"
         End If
