@@ -55,13 +55,13 @@ Public Class UpdateTests
         Return String.Format("http://127.0.0.1:{0}/", port)
     End Function
 
-    ' Starts the program in the install folder, clicks the given points of its windows in turn, waits for it to end
-    ' and returns what the service tool stand-in it started wrote to its log.
-    Private Function Run(webOrg As String, home As String, ParamArray clicks() As String) As String
+    ' Starts the program in the install folder with HOME at installedIn (where the folder dialog's Personal leads), clicks
+    ' the given points of its windows in turn, waits for it to end and returns the service tool stand-in's log in installedIn.
+    Private Function Run(webOrg As String, installedIn As String, ParamArray clicks() As String) As String
         Dim info As New ProcessStartInfo("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AzureBootloader.exe")) With {.UseShellExecute = False, .WorkingDirectory = _install}
         info.EnvironmentVariables("WEBORG") = webOrg
         info.EnvironmentVariables("MONO_IOMAP") = "all"
-        info.EnvironmentVariables("HOME") = home
+        info.EnvironmentVariables("HOME") = installedIn
         Using program As Process = Process.Start(info)
             For Each click In clicks
                 Dim parts As String() = click.Split("|"c)
@@ -72,7 +72,7 @@ Public Class UpdateTests
             If Not ended Then program.Kill()
             Assert.True(ended, "the program did not end")
         End Using
-        Dim log As String = Path.Combine(home, "ID_Servicetool.log")
+        Dim log As String = Path.Combine(installedIn, "ID_Servicetool.log")
         For i As Integer = 1 To 100
             If File.Exists(log) Then Exit For
             Thread.Sleep(100)
