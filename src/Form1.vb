@@ -51,13 +51,12 @@ Public Class Form1
                 Me.SetTopLevel(True)
                 Txt_Status.Text = "Zoek naar nieuwe versie" & vbNewLine & Txt_Status.Text
                 Me.Refresh()
-                Dim myWebRequest As New WebClient
                 Dim myWebContent As String = WebOrg & "release/Info.xml"
-                Dim myWebReader As New IO.StreamReader(myWebRequest.OpenRead(myWebContent))
-                configDoc.Load(myWebReader)
-                nodes = configDoc.GetElementsByTagName("VolgNummer")
-                _internetVersie = nodes.Item(0).ChildNodes.Item(0).InnerText.Trim
-                myWebReader.Close()
+                Using myWebRequest As New WebClient, myWebReader As New IO.StreamReader(myWebRequest.OpenRead(myWebContent))
+                    configDoc.Load(myWebReader)
+                    nodes = configDoc.GetElementsByTagName("VolgNummer")
+                    _internetVersie = nodes.Item(0).ChildNodes.Item(0).InnerText.Trim
+                End Using
                 Try
 
                     Txt_Status.Text = currentVersionText & Space(1) & HuidigeParVersie() & vbNewLine & Txt_Status.Text
@@ -137,7 +136,12 @@ Public Class Form1
         End If
         startInfoPgr.WorkingDirectory = _instalLocation
         startInfoPgr.UseShellExecute = True
-        Process.Start(startInfoPgr)
+        Try
+            Process.Start(startInfoPgr)
+        Catch ex As Exception
+            Txt_Status.Text = problemsAtStartUpText & Space(1) & ex.Message & vbNewLine & Txt_Status.Text
+            Return
+        End Try
 
         End
     End Sub

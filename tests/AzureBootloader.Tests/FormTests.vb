@@ -36,6 +36,15 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub MissingServiceToolIsReportedInTheStatusBox()
+        Using form As New Form1
+            Field("_instalLocation").SetValue(form, _folder)
+            CallPrivate(form, "StartServiceTool")
+            Assert.StartsWith("Problemen tijdens het opstarten", form.Controls("Txt_Status").Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CurrentVersionIsZeroWithoutLocalInfoElseItsFirstLine()
         Using form As New Form1
             Field("_instalLocation").SetValue(form, _folder)
