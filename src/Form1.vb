@@ -49,7 +49,7 @@ Public Class Form1
             Dim nodes As XmlNodeList
             Try
                 Me.SetTopLevel(True)
-                Txt_Status.Text = "Zoek naar nieuwe versie" & vbNewLine & Txt_Status.Text
+                Txt_Status.Text = searchForNewVersionText & vbNewLine & Txt_Status.Text
                 Me.Refresh()
                 Dim myWebContent As String = WebOrg & "release/Info.xml"
                 Using myWebRequest As New WebClient, myWebReader As New IO.StreamReader(myWebRequest.OpenRead(myWebContent))
@@ -71,7 +71,7 @@ Public Class Form1
                     'Maak de noodzaklijke folders
                     'Maak de aanpassinge
                     If _allFiles.Count > 0 Then
-                        Txt_Status.Text = "Nieuwe bestand beschikbaar" & vbNewLine & Txt_Status.Text
+                        Txt_Status.Text = newFilesAvailableText & vbNewLine & Txt_Status.Text
                         Pgb_Progresss.Visible = True
                         lbl_Status.Text = _allFiles.Count.ToString() & Space(1) & fileToUpdateText
                         Pgb_Progresss.Maximum = _allFiles.Count - 1
