@@ -147,11 +147,10 @@ Public Class Form1
     End Sub
 
     Private Function HuidigeParVersie() As String
-        Dim strVolNumer As String() = {vbNewLine}
         Dim lokaleVersie As String
         If IO.File.Exists(String.Format("{0}\Info.xml", _instalLocation)) Then
             Using reader As New IO.StreamReader(String.Format("{0}\Info.xml", _instalLocation))
-                lokaleVersie = reader.ReadToEnd.Split(strVolNumer, StringSplitOptions.None)(0)
+                lokaleVersie = reader.ReadToEnd.Split({vbNewLine}, StringSplitOptions.None)(0)
             End Using
         Else
             lokaleVersie = "0"
@@ -208,29 +207,24 @@ Public Class Form1
 
     Private Sub BepaalAanpassen(ByVal locatie As String, ByVal xmlnode As XmlNodeList)
         For i As Integer = 0 To xmlnode.Count - 1
-            With _allFiles
-                Dim model As FileInfo
-                model.Naam = xmlnode(i).ChildNodes(1).InnerText.Trim
-                model.Lokatie = xmlnode(i).ChildNodes(2).InnerText.Trim
-                Dim date1 As String = xmlnode(i).ChildNodes(3).InnerText.Trim
-                model.DateTijd = DateTime.ParseExact(date1, "d/M/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
-                model.Informatie = xmlnode(i).ChildNodes(4).InnerText.Trim
-                If model.Informatie.ToLower <> "delete" Then
-                    Dim gebruinksmap As String = String.Format("{0}\{1}\{2}", locatie, model.Lokatie, model.Naam)
-                    If Not IsInsideFolder(locatie, gebruinksmap) Then
-                        Continue For
-                    End If
-                    Dim compareTime As DateTime
-                    If IO.File.Exists(gebruinksmap) Then
-                        compareTime = IO.File.GetCreationTime(gebruinksmap)
-                        If model.DateTijd > compareTime Then
-                            _allFiles.Add(model)
-                        End If
-                    Else
+            Dim model As FileInfo
+            model.Naam = xmlnode(i).ChildNodes(1).InnerText.Trim
+            model.Lokatie = xmlnode(i).ChildNodes(2).InnerText.Trim
+            model.DateTijd = DateTime.ParseExact(xmlnode(i).ChildNodes(3).InnerText.Trim, "d/M/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
+            model.Informatie = xmlnode(i).ChildNodes(4).InnerText.Trim
+            If model.Informatie.ToLower <> "delete" Then
+                Dim gebruinksmap As String = String.Format("{0}\{1}\{2}", locatie, model.Lokatie, model.Naam)
+                If Not IsInsideFolder(locatie, gebruinksmap) Then
+                    Continue For
+                End If
+                If IO.File.Exists(gebruinksmap) Then
+                    If model.DateTijd > IO.File.GetCreationTime(gebruinksmap) Then
                         _allFiles.Add(model)
                     End If
+                Else
+                    _allFiles.Add(model)
                 End If
-            End With
+            End If
         Next
     End Sub
     Private Function IsInsideFolder(ByVal baseFolder As String, ByVal path As String) As Boolean
@@ -299,8 +293,7 @@ Public Class Form1
     End Sub
 
     Public Sub OpenSelectFileWindow()
-        Dim fileDialog As FolderBrowserDialog
-        fileDialog = New FolderBrowserDialog
+        Dim fileDialog As New FolderBrowserDialog
         fileDialog.ShowNewFolderButton = True
         fileDialog.Description = selectInstallLocationTitle
 
