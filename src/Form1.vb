@@ -51,8 +51,8 @@ Public Class Form1
                 Me.SetTopLevel(True)
                 Txt_Status.Text = searchForNewVersionText & vbNewLine & Txt_Status.Text
                 Me.Refresh()
-                Dim myWebContent As String = WebOrg & "release/Info.xml"
-                Using myWebRequest As New WebClient, myWebReader As New IO.StreamReader(myWebRequest.OpenRead(myWebContent))
+                Dim myWebAddress As String = WebOrg & "release/Info.xml"
+                Using myWebClient As New WebClient, myWebReader As New IO.StreamReader(myWebClient.OpenRead(myWebAddress))
                     configDoc.Load(myWebReader)
                     nodes = configDoc.GetElementsByTagName("VolgNummer")
                     _internetVersie = nodes.Item(0).ChildNodes.Item(0).InnerText.Trim
@@ -76,25 +76,25 @@ Public Class Form1
                         lbl_Status.Text = _allFiles.Count.ToString() & Space(1) & fileToUpdateText
                         Pgb_Progresss.Maximum = _allFiles.Count - 1
                         Me.Refresh()
-                        For AantalBestanden As Integer = 0 To _allFiles.Count - 1
-                            With _allFiles(AantalBestanden)
+                        For bestandNummer As Integer = 0 To _allFiles.Count - 1
+                            With _allFiles(bestandNummer)
                                 locatie = .Lokatie
-                                Dim dringName As String
-                                Pgb_Progresss.Value = AantalBestanden
-                                lbl_Info.Text = processingFileText & Space(1) & AantalBestanden.ToString()
+                                Dim webMap As String
+                                Pgb_Progresss.Value = bestandNummer
+                                lbl_Info.Text = processingFileText & Space(1) & bestandNummer.ToString()
                                 Me.Refresh()
                                 If .Naam <> "" Then
                                     If locatie = "\" Then
-                                        dringName = ""
+                                        webMap = ""
                                         locatie = ""
                                     Else
-                                        dringName = locatie & "/"
+                                        webMap = locatie & "/"
                                         locatie &= "\"
 
                                     End If
                                     RenameIfPossible(String.Format("{0}\", staticMapLocatie), locatie, .Naam)
                                     Label2.Text = .Naam
-                                    If GetFileFromWeb(String.Format("{0}{1}{2}", _ophaalLocatie, dringName, .Naam), String.Format("{0}\{1}{2}", staticMapLocatie, locatie, .Naam)) Then
+                                    If GetFileFromWeb(String.Format("{0}{1}{2}", _ophaalLocatie, webMap, .Naam), String.Format("{0}\{1}{2}", staticMapLocatie, locatie, .Naam)) Then
                                         Txt_Status.Text = String.Format("  {0}\{1}{2}{3}{4}", updatedText, locatie, .Naam, vbNewLine, Txt_Status.Text)
                                     Else
                                         Txt_Status.Text = String.Format("\{0}{1}  {2}{3}{4}", locatie, .Naam, cannotFetchFileText, vbNewLine, Txt_Status.Text)
@@ -158,8 +158,8 @@ Public Class Form1
         Return lokaleVersie
     End Function
 
-    Private Function GetFileFromWeb(ByVal webLocationName As String, ByVal directionName As String) As Boolean
-        DownloadFile(webLocationName, directionName)
+    Private Function GetFileFromWeb(ByVal webLocationName As String, ByVal destinationName As String) As Boolean
+        DownloadFile(webLocationName, destinationName)
         _finished = Klaar.Bezig
         Do While _finished = Klaar.Bezig
             Application.DoEvents()
@@ -213,12 +213,12 @@ Public Class Form1
             model.DateTijd = DateTime.ParseExact(xmlnode(i).ChildNodes(3).InnerText.Trim, "d/M/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
             model.Informatie = xmlnode(i).ChildNodes(4).InnerText.Trim
             If model.Informatie.ToLower <> "delete" Then
-                Dim gebruinksmap As String = String.Format("{0}\{1}\{2}", locatie, model.Lokatie, model.Naam)
-                If Not IsInsideFolder(locatie, gebruinksmap) Then
+                Dim lokaalBestand As String = String.Format("{0}\{1}\{2}", locatie, model.Lokatie, model.Naam)
+                If Not IsInsideFolder(locatie, lokaalBestand) Then
                     Continue For
                 End If
-                If IO.File.Exists(gebruinksmap) Then
-                    If model.DateTijd > IO.File.GetCreationTime(gebruinksmap) Then
+                If IO.File.Exists(lokaalBestand) Then
+                    If model.DateTijd > IO.File.GetCreationTime(lokaalBestand) Then
                         _allFiles.Add(model)
                     End If
                 Else
@@ -236,9 +236,9 @@ Public Class Form1
         Try
             Dim totalNaam As String = String.Format("{0}{1}{2}", locatie, map, naam)
             If IO.File.Exists(totalNaam) Then
-                Dim oldExists As String = String.Format("{0}{1}OLD_{2}", locatie, map, naam)
-                If IO.File.Exists(oldExists) Then
-                    IO.File.Delete(oldExists)
+                Dim oldNaam As String = String.Format("{0}{1}OLD_{2}", locatie, map, naam)
+                If IO.File.Exists(oldNaam) Then
+                    IO.File.Delete(oldNaam)
                     Txt_Status.Text = String.Format("{0}_OLD removed {1}{2}", naam, vbNewLine, Txt_Status.Text)
                 End If
                 Rename(totalNaam, String.Format("{0}\{1}\OLD_{2}", locatie, map, naam))
